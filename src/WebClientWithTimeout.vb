@@ -13,7 +13,7 @@ Public Class WebClientWithTimeout
         If res IsNot Nothing Then
             res.Timeout = Timeout
             ' Closes the connection after each response.
-            res.Headers.Add("Connection", "close")
+            If TypeOf res Is HttpWebRequest Then CType(res, HttpWebRequest).KeepAlive = False Else res.Headers.Add("Connection", "close")
         End If
 
         Return res
