@@ -1,5 +1,4 @@
 Imports System.Net
-Imports System.Security.Permissions
 
 Public Class WebClientWithTimeout
     Inherits WebClient
