@@ -22,7 +22,7 @@ Module SQLModule
 
             End Using
         Catch ex As Exception
-            MsgBox(ex.Message.ToString())
+            MsgBox(ex.Message)
         End Try
     End Function
     ''' <summary>
@@ -42,7 +42,7 @@ Module SQLModule
             sqlCommand.Dispose()
         Catch ex As Exception
             m_Connection.Close()
-            MsgBox(ex.Message.ToString())
+            MsgBox(ex.Message)
         End Try
     End Function
 
