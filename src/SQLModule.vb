@@ -16,9 +16,9 @@ Module SQLModule
                 cd.Connection = cn
                 cd.CommandText = sql
                 cn.Open()
-                Dim dau = Convert.ToDateTime(cd.ExecuteScalar)
+                Dim serverTime = Convert.ToDateTime(cd.ExecuteScalar)
                 cn.Close()
-                Return dau
+                Return serverTime
 
             End Using
         Catch ex As Exception
